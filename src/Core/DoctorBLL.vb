@@ -1,0 +1,8 @@
+Namespace Cylaza.Mediware.CAS.Core
+    Public Class DoctorBLL
+        ' sCriteria filters the doctors, read as A; the page passes three more values, all empty, and none is read.
+        Public Function GetDatatable(ByVal sCriteria As String, ByVal ParamArray sNotRead() As String) As DataTable
+            Return DataAccess.GetDataTable("SELECT A.DOC_NAME AS DocName, A.DO_CODE AS DoCode FROM DOCTOR A WHERE " & sCriteria & " ORDER BY A.DOC_NAME")
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,4 @@
+Namespace Cylaza.Mediware.CAS.Core
+    Public Class InvestigationBLL
+    End Class
+End Namespace

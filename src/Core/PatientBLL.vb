@@ -3,7 +3,7 @@ Imports MySqlConnector
 Namespace Cylaza.Mediware.CAS.Core
     Public Class PatientBLL
         ' Patient numbers are ten characters; a number typed without its leading zeros gets them back.
-        Public Const PatientNumberLength As Integer = 10
+        Private Const PatientNumberLength As Integer = 10
 
         ' The page passes four more values, all empty; none of them is read.
         Public Function GetPatientById(ByVal sPatientNo As String, ByVal ParamArray sNotRead() As String) As DataTable
@@ -12,7 +12,7 @@ Namespace Cylaza.Mediware.CAS.Core
         End Function
 
         Public Function PatientNumberConvert(ByVal sPatientNo As String) As String
-            sPatientNo = sPatientNo.Trim.ToUpper
+            sPatientNo = sPatientNo.Trim
             If sPatientNo.Length < PatientNumberLength AndAlso IsNumeric(sPatientNo) Then
                 Return sPatientNo.PadLeft(PatientNumberLength, "0"c)
             End If

@@ -734,7 +734,7 @@ Partial Class PAssessment_PAssessmentAjax
                 Case "O"
 
 
-                    dt = objFeedBackBLL.GetOutPatientList(" AND TRUNC(visitdetl.vsd_date) = trunc(sysdate)", "")
+                    dt = objFeedBackBLL.GetOutPatientList(" AND TRUNC(visitdetl.vsd_date) = TO_DATE ('" + FDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "',  'dd/MM/yyyy')", "")
                     sbPat.AppendLine(" <div id='DivDashBoardApp' class='LGShadow' style='height: 408px;width:100%;'>")
                     sbPat.AppendLine("    <h1>OP Patients List</h1>")
                     sbPat.AppendLine("        <div id='DivAppList' style='height:362px'>")

@@ -66,7 +66,7 @@ Public Class FeedbackTests
     End Sub
 
     <Fact>
-    Public Sub TodaysOutPatientVisitsInTheListedStatuses()
+    Public Sub OutPatientVisitsOfTheDateInTheListedStatuses()
         Dim sArrived As String = NewPatient("ARRIVED"), sCancelled As String = NewPatient("CANCELLED"), sYesterday As String = NewPatient("YESTERDAY")
         Dim sVisitNo As String = Visit(sArrived, Date.Now, "V")
         AddFeedback(sArrived, "O", Nothing, sVisitNo, Date.Now)
@@ -83,6 +83,10 @@ Public Class FeedbackTests
         Assert.Contains("<th>Token</th>", sPage)
         Assert.DoesNotContain(sCancelled, sPage)
         Assert.DoesNotContain(sYesterday, sPage)
+
+        Dim sYesterdays As String = Browser.SignedIn().Ask("ReqType=FB_GetPatientsForFbGeneration&Type=O&Date=" & Date.Today.AddDays(-1).ToString("dd/MM/yyyy"))
+        Assert.Single(Browser.RowsWith(sYesterdays, sYesterday))
+        Assert.DoesNotContain(sArrived, sYesterdays)
     End Sub
 
     <Fact>

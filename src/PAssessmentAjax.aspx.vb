@@ -68,13 +68,13 @@ Partial Class PAssessment_PAssessmentAjax
             End If
             If (Request("ctrlId") <> "") Then
                 For Each item As DataRow In dtDoctor.Rows
-                    sbDoctor.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctorAsscess('" + item("DocName").ToString.Replace("'", "\'") + "','" + HttpUtility.JavaScriptStringEncode(Request("ctrlId")) + "','" & item("DoCode") & "');"">" & Regex.Replace(item("DocName").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" + HttpUtility.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sbDoctor.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctorAsscess('" + item("DocName").ToString.Replace("'", "\'") + "','" + HttpUtility.JavaScriptStringEncode(Request("ctrlId")) + "','" & item("DoCode") & "');"">" & Regex.Replace(item("DocName").ToString, Regex.Escape(sWord), "<span style='color:red'>" + HttpUtility.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                 Next
             Else
 
 
                 For Each item As DataRow In dtDoctor.Rows
-                    sbDoctor.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctorAsscess('" + item("DocName").ToString.Replace("'", "\'") + "','" & item("DoCode") & "');"">" & Regex.Replace(item("DocName").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" + HttpUtility.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    sbDoctor.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctorAsscess('" + item("DocName").ToString.Replace("'", "\'") + "','" & item("DoCode") & "');"">" & Regex.Replace(item("DocName").ToString, Regex.Escape(sWord), "<span style='color:red'>" + HttpUtility.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                 Next
             End If
 
@@ -105,7 +105,7 @@ Partial Class PAssessment_PAssessmentAjax
             End If
 
             For Each item As DataRow In dtEmployee.Rows
-                sbEmployee.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" + item("EMPNAME").ToString.Replace("'", "\'") + "','" & item("EMPCODE") & "');"">" & Regex.Replace(item("EMPNAME").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" + HttpUtility.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                sbEmployee.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" + item("EMPNAME").ToString.Replace("'", "\'") + "','" & item("EMPCODE") & "');"">" & Regex.Replace(item("EMPNAME").ToString, Regex.Escape(sWord), "<span style='color:red'>" + HttpUtility.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
             Next
 
             If dtEmployee.Rows.Count > 0 Then
@@ -135,7 +135,7 @@ Partial Class PAssessment_PAssessmentAjax
             End If
 
             For Each item As DataRow In dtOptions.Rows
-                sbOptionList.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectOption('" + item("PFC_OPTION").ToString.Replace("'", "\'") + "','" & item("PFOP_SLNO") & "');"">" & Regex.Replace(item("PFC_OPTION").ToString, sWord.Replace(".", "\."), "<span style='color:red'>" + HttpUtility.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                sbOptionList.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:SelectOption('" + item("PFC_OPTION").ToString.Replace("'", "\'") + "','" & item("PFOP_SLNO") & "');"">" & Regex.Replace(item("PFC_OPTION").ToString, Regex.Escape(sWord), "<span style='color:red'>" + HttpUtility.HtmlEncode(sWord) + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
             Next
 
             If dtOptions.Rows.Count > 0 Then
@@ -201,7 +201,7 @@ Partial Class PAssessment_PAssessmentAjax
             sbHome.AppendLine("        <th style='text-align: left;'>Assessment Date</th>")
             sbHome.AppendLine("        <th style='text-align: left;'>Expected Admission Date</th>")
             sbHome.AppendLine("        <th style='text-align: left;'>Assessment No.</th>")
-            sbHome.AppendLine("        <th style='display:none;'AssessemntNum</th>")
+            sbHome.AppendLine("        <th style='display:none;'>AssessemntNum</th>")
             sbHome.AppendLine("        <th style='text-align: left;'>Ip No</th>")
             sbHome.AppendLine("        <th style='text-align: left;'>Doctor</th>")
             sbHome.AppendLine("        <th style='text-align: left;'>Mobile No</th>")

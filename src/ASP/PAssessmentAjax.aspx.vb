@@ -32,16 +32,14 @@ Namespace ASP
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function BuildTitleControl() As System.Web.UI.HtmlControls.HtmlTitle
-            Dim title As New System.Web.UI.HtmlControls.HtmlTitle()
-            Return title
+            Return New System.Web.UI.HtmlControls.HtmlTitle()
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function BuildHeadControl() As System.Web.UI.HtmlControls.HtmlHead
             Dim head As New System.Web.UI.HtmlControls.HtmlHead("head")
-            Dim title As System.Web.UI.HtmlControls.HtmlTitle = BuildTitleControl()
             Dim parser As IParserAccessor = head
-            parser.AddParsedSubObject(title)
+            parser.AddParsedSubObject(BuildTitleControl())
             Return head
         End Function
 
@@ -61,17 +59,13 @@ Namespace ASP
         Private Sub BuildControlTree(ByVal page As passessment_passessmentajax_aspx)
             ' Culture is set before any control is built so that every control picks it up.
             Me.InitializeCulture()
-            Dim head As System.Web.UI.HtmlControls.HtmlHead
-            Dim form As System.Web.UI.HtmlControls.HtmlForm
             Dim parser As IParserAccessor = page
             ' The order of these calls is the order of the rendered markup, so the doctype must
             ' come first.
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & vbCrLf & "<!DOCTYPE html PUBLIC ""-//W3C//DTD XHTML 1.0 Transitional//EN"" ""http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd"">" & vbCrLf & vbCrLf & "<html xmlns=""http://www.w3.org/1999/xhtml"">" & vbCrLf))
-            head = BuildHeadControl()
-            parser.AddParsedSubObject(head)
+            parser.AddParsedSubObject(BuildHeadControl())
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "<body>" & vbCrLf & "    "))
-            form = BuildFormControl()
-            parser.AddParsedSubObject(form)
+            parser.AddParsedSubObject(BuildFormControl())
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "</body>" & vbCrLf & "</html>" & vbCrLf))
         End Sub
 
